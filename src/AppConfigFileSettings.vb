@@ -57,6 +57,20 @@ Public Class AppConfigFileSettings
     End Function
 
     Public Shared Sub AddToAppSettings(ByVal KeyName As String, ByVal KeyValue As String)
+        Dim doc As New XmlDocument
+        doc.Load(apconfigPath)
+
+        For Each element As XmlElement In doc.DocumentElement
+            If element.Name = "appSettings" Then
+                ' Key first and value second, as ReadAppSettings and UpdateAppSettings read them.
+                Dim node As XmlElement = doc.CreateElement("add")
+                node.SetAttribute("key", KeyName)
+                node.SetAttribute("value", KeyValue)
+                element.AppendChild(node)
+            End If
+        Next
+
+        doc.Save(apconfigPath)
 
     End Sub
 

@@ -103,7 +103,7 @@ Partial Public Class Connect
     End Sub
 
 
-    Private Sub objCommandComboBox_Change(ByVal Ctrl As Microsoft.Office.Core.CommandBarComboBox)
+    Private Sub objCommandComboBox_Change(ByVal Ctrl As Microsoft.Office.Core.CommandBarComboBox) Handles objCommandComboBox.Change
         Dim str As String = ""
         Try
             ' A text missing from the table yields Nothing, so ToString throws and the error is
@@ -116,7 +116,7 @@ Partial Public Class Connect
     End Sub
 
 
-    Private Sub CommandBarRefreshButton_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub CommandBarRefreshButton_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles objCommandRefreshButton.Click
         Try
             ' Only one progress window at a time; DoEvents lets it paint before the download
             ' blocks the UI thread.
