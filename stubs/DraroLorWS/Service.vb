@@ -6,7 +6,7 @@ Imports System.IO
 Imports System.Net
 Imports System.Xml
 
-Public Module Service
+Public Module DraroLorWsStandIn
     Const SoapNs As String = "http://schemas.xmlsoap.org/soap/envelope/"
     Const XsiNs As String = "http://www.w3.org/2001/XMLSchema-instance"
 
@@ -38,7 +38,7 @@ Public Module Service
                     Do
                         Answer(listener.GetContext(), dataFile, customFields)
                     Loop
-                Catch ex As Exception When Not listener.IsListening
+                Catch ex As HttpListenerException ' the listener was closed
                 End Try
             End Sub)
         serve.IsBackground = True
