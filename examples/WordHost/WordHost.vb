@@ -49,6 +49,14 @@ Public Class WordHost
         answerer.Dispose()
     End Sub
 
+    Private Sub PrintStandardBar()
+        Dim captions As New List(Of String)
+        For i As Integer = 1 To StandardBar.Controls.Count
+            captions.Add(StandardBar.Controls.Item(i).Caption)
+        Next
+        Console.WriteLine("Standard bar: {0}", If(captions.Count = 0, "(no controls)", String.Join(", ", captions)))
+    End Sub
+
     Private Sub answerer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles answerer.Tick
         For Each form As Form In Application.OpenForms
             Dim text As Reflection.FieldInfo = form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
@@ -63,6 +71,7 @@ Public Class WordHost
 
     Public Shared Sub Main()
         Dim host As New WordHost
+        host.PrintStandardBar()
         Console.WriteLine("Commands: refresh, list, pick TEXT, doc, quit")
         Do
             Dim line As String = If(Console.ReadLine(), "quit").Trim()
@@ -77,10 +86,7 @@ Public Class WordHost
                 Case "doc" : Console.WriteLine(host.App.Selection.DocumentText)
                 Case "quit"
                     host.Quit()
-                    Console.WriteLine("Controls left on the Standard bar: {0}", host.StandardBar.Controls.Count)
-                    For i As Integer = 1 To host.StandardBar.Controls.Count
-                        Console.WriteLine(host.StandardBar.Controls.Item(i).Caption)
-                    Next
+                    host.PrintStandardBar()
                     Exit Do
                 Case Else : Console.WriteLine("Commands: refresh, list, pick TEXT, doc, quit")
             End Select
