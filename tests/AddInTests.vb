@@ -97,7 +97,6 @@ Public Class AddInTests
         host = New WordHost
         host.Quit()
         Assert.Equal(0, host.StandardBar.Controls.Count)
-        host = Nothing
     End Sub
 
     <Fact>
