@@ -70,8 +70,8 @@ Public Module DraroLorWsStandIn
                         tags.WriteXmlSchema(w)
                         tags.WriteXml(w, Data.XmlWriteMode.DiffGram)
                     Case "GetLastSyncDateTime"
-                        Dim stamp As Date = File.GetLastWriteTime(dataFile)
-                        WriteResult(w, action, "xsd:dateTime", stamp.AddTicks(-(stamp.Ticks Mod TimeSpan.TicksPerSecond)).ToString("s"))
+                        ' "s" gives whole seconds.
+                        WriteResult(w, action, "xsd:dateTime", File.GetLastWriteTime(dataFile).ToString("s"))
                     Case "GetLetterTagsCustomFieldCounts"
                         WriteResult(w, action, "xsd:int", customFields.ToString)
                     Case Else
