@@ -46,14 +46,6 @@ Public Class AddInTests
         AppConfigFileSettings.UpdateAppSettings("LastSyncDateTime", Date.Now.AddDays(-daysAgo).ToString)
     End Sub
 
-    Private Function Tags() As List(Of String)
-        Dim list As New List(Of String)
-        For i As Integer = 1 To host.TagList.ListCount
-            list.Add(host.TagList.List(i))
-        Next
-        Return list
-    End Function
-
     <Fact>
     Public Sub StartUpMakesTheSettingsFileAndFillsTheListFromAFreshCache()
         host = New WordHost
@@ -66,7 +58,7 @@ Public Class AddInTests
         PointAtService(False)
         WriteCache(3)
         host = New WordHost
-        Assert.Equal({"Client Name", "Client Address", "Claim Number", "Letter Date"}, Tags())
+        Assert.Equal({"Client Name", "Client Address", "Claim Number", "Letter Date"}, host.Tags())
         Assert.Empty(host.Messages)
     End Sub
 
@@ -75,7 +67,7 @@ Public Class AddInTests
         PointAtService(True, 1)
         WriteCache(10)
         host = New WordHost
-        Assert.Equal("Custom Field1", Tags().Last())
+        Assert.Equal("Custom Field1", host.Tags().Last())
     End Sub
 
     <Fact>
@@ -108,7 +100,7 @@ Public Class AddInTests
         Assert.Equal("Data updated successfully.", host.Messages.Last())
         Assert.True(File.Exists(cacheFile))
         Assert.Equal(Date.Now, Date.Parse(AppConfigFileSettings.ReadAppSettings("LastSyncDateTime")), TimeSpan.FromMinutes(1))
-        Assert.Equal({"Client Name", "Client Address", "Claim Number", "Letter Date", "Custom Field1", "Custom Field2", "Custom Field3"}, Tags())
+        Assert.Equal({"Client Name", "Client Address", "Claim Number", "Letter Date", "Custom Field1", "Custom Field2", "Custom Field3"}, host.Tags())
         host.Pick("Custom Field2")
         Assert.Equal("##customField2", host.App.Selection.DocumentText)
     End Sub
@@ -124,7 +116,7 @@ Public Class AddInTests
         File.SetLastWriteTime(dataFile, Date.Now.AddMinutes(1))
         host.Refresh()
         Assert.Equal("Data updated successfully.", host.Messages.Last())
-        Assert.Contains("Letter Day", Tags())
+        Assert.Contains("Letter Day", host.Tags())
     End Sub
 
     <Fact>
@@ -137,7 +129,7 @@ Public Class AddInTests
         host.Refresh()
         Assert.Contains("WebException", host.Messages(0))
         Assert.Equal("No update from server available.", host.Messages(1))
-        Assert.Contains("Letter Day", Tags())
+        Assert.Contains("Letter Day", host.Tags())
     End Sub
 
     <Fact>

@@ -34,6 +34,14 @@ Public Class WordHost
         End Get
     End Property
 
+    Public Function Tags() As List(Of String)
+        Dim list As New List(Of String)
+        For i As Integer = 1 To TagList.ListCount
+            list.Add(TagList.List(i))
+        Next
+        Return list
+    End Function
+
     Public Sub Refresh()
         StandardBar.Controls.Item("Refresh").Execute()
     End Sub
@@ -78,10 +86,7 @@ Public Class WordHost
             Dim command As String = line.Split(" "c)(0)
             Select Case command
                 Case "refresh" : host.Refresh()
-                Case "list"
-                    For i As Integer = 1 To host.TagList.ListCount
-                        Console.WriteLine(host.TagList.List(i))
-                    Next
+                Case "list" : host.Tags().ForEach(AddressOf Console.WriteLine)
                 Case "pick" : host.Pick(line.Substring(command.Length).Trim())
                 Case "doc" : Console.WriteLine(host.App.Selection.DocumentText)
                 Case "quit"
