@@ -380,7 +380,7 @@ Partial Public Class Connect
             Dim customFieldCounts As Integer = 0
             Dim i As Integer
 
-            If Not (value Is Nothing) Or Not (value.ToString = "") Then
+            If Not (value Is Nothing) AndAlso Not (value.ToString = "") Then
                 customFieldCounts = Convert.ToInt32(value)
             Else
                 customFieldCounts = 0
