@@ -14,7 +14,7 @@ Partial Public Class Connect
     ''' <summary>
     ''' Cache file lives in the user's Documents folder and survives between sessions.
     ''' </summary>
-    Dim xmlPath As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\" + "DrarolorData.xml"
+    Dim xmlPath As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\DrarolorData.xml"
     ''' <summary>
     ''' Index 0 names the web service URL setting; index 1 holds the last sync stamp.
     ''' </summary>
@@ -187,8 +187,6 @@ Partial Public Class Connect
 
     Private Function ReadXml() As Boolean
 
-        Dim filePath As String = xmlPath
-
         ' Replaced before parsing, so a read error leaves empty lists rather than stale ones.
         optionArrayList = New ArrayList
         optionHashTable = New Hashtable
@@ -198,7 +196,7 @@ Partial Public Class Connect
             Dim readerSettings As New System.Xml.XmlReaderSettings
             readerSettings.DtdProcessing = System.Xml.DtdProcessing.Prohibit
             readerSettings.XmlResolver = Nothing
-            Using reader As System.Xml.XmlReader = System.Xml.XmlReader.Create(filePath, readerSettings)
+            Using reader As System.Xml.XmlReader = System.Xml.XmlReader.Create(xmlPath, readerSettings)
                 ds.ReadXml(reader)
             End Using
 
@@ -225,7 +223,7 @@ Partial Public Class Connect
 
         Dim objDraroLor As New DraroLorWs.Service
         Dim lettertagsDataSet As DataSet
-        objDraroLor.Url = AppConfigFileSettings.ReadAppSettings(configKeys(0).ToString)
+        objDraroLor.Url = AppConfigFileSettings.ReadAppSettings(configKeys(0))
         Try
 
             SetLocalSyncDateTime()
@@ -312,7 +310,7 @@ Partial Public Class Connect
         Try
             Dim value As Object
             Dim objDraroLor As New DraroLorWs.Service
-            objDraroLor.Url = AppConfigFileSettings.ReadAppSettings(configKeys(0).ToString)
+            objDraroLor.Url = AppConfigFileSettings.ReadAppSettings(configKeys(0))
             value = objDraroLor.GetLastSyncDateTime
             If Not (value Is Nothing) AndAlso Not (value.ToString = "") Then
                 serverSyncDateTime = Convert.ToDateTime(value)
@@ -326,7 +324,7 @@ Partial Public Class Connect
     End Function
     Private Function SetLocalSyncDateTime() As DateTime
         Dim value As String = ""
-        value = AppConfigFileSettings.ReadAppSettings(configKeys(1).ToString)
+        value = AppConfigFileSettings.ReadAppSettings(configKeys(1))
         If value <> "" Then
             ' Parsed with the current culture, matching the ToString used when the stamp is saved.
             localSyncDateTime = Convert.ToDateTime(value)
@@ -338,7 +336,7 @@ Partial Public Class Connect
         Try
             ' Stores the server's stamp, not the local clock, so the next comparison uses server
             ' time.
-            AppConfigFileSettings.UpdateAppSettings(configKeys(1).ToString, serverSyncDateTime.ToString)
+            AppConfigFileSettings.UpdateAppSettings(configKeys(1), serverSyncDateTime.ToString)
             Return True
 
         Catch ex As Exception
@@ -375,7 +373,7 @@ Partial Public Class Connect
 
 
             Dim objDraroLor As New DraroLorWs.Service
-            objDraroLor.Url = AppConfigFileSettings.ReadAppSettings(configKeys(0).ToString)
+            objDraroLor.Url = AppConfigFileSettings.ReadAppSettings(configKeys(0))
             Dim value As Object = objDraroLor.GetLetterTagsCustomFieldCounts
             Dim customFieldCounts As Integer = 0
             Dim i As Integer
