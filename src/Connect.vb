@@ -133,7 +133,7 @@ Partial Public Class Connect
         Finally
             ' Runs after errors too, so the window always closes and a result message always
             ' follows.
-            If ofrmProgress Is Nothing = False Then
+            If ofrmProgress IsNot Nothing Then
                 ofrmProgress.Close()
             End If
             ofrmProgress = Nothing
@@ -202,7 +202,7 @@ Partial Public Class Connect
 
             ' Only the first table is used; its rows need text and value columns, and a duplicate
             ' text makes Add throw.
-            If ds.Tables(0) Is Nothing = False Then
+            If ds.Tables(0) IsNot Nothing Then
 
                 For Each dr As DataRow In ds.Tables(0).Rows
                     ' Both are keyed by trimmed text so the combo's text matches the table key.
@@ -256,7 +256,7 @@ Partial Public Class Connect
           
 
 
-            If lettertagsDataSet Is Nothing = False Then
+            If lettertagsDataSet IsNot Nothing Then
                 AddCustomFields(lettertagsDataSet)
                 ' Written before the stamp is saved, so the local stamp only advances once the
                 ' file exists.
