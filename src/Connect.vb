@@ -306,7 +306,7 @@ Partial Public Class Connect
             Return False
         End Try
     End Function
-    Private Function SetServerSyncDateTime() As DateTime
+    Private Sub SetServerSyncDateTime()
         Try
             Dim value As Object
             Dim objDraroLor As New DraroLorWs.Service
@@ -321,8 +321,8 @@ Partial Public Class Connect
         Catch ex As Exception
             serverSyncDateTime = New Date
         End Try
-    End Function
-    Private Function SetLocalSyncDateTime() As DateTime
+    End Sub
+    Private Sub SetLocalSyncDateTime()
         Dim value As String = ""
         value = AppConfigFileSettings.ReadAppSettings(configKeys(1))
         If value <> "" Then
@@ -331,7 +331,7 @@ Partial Public Class Connect
         Else
             localSyncDateTime = New Date
         End If
-    End Function
+    End Sub
     Private Function ChangeLocalSyncDateTime() As Boolean
         Try
             ' Stores the server's stamp, not the local clock, so the next comparison uses server
