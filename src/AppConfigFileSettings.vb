@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Xml
 
 Public Class AppConfigFileSettings
-    Shared apconfigPath As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\DrarolorAddin.Config"
+    Shared appConfigPath As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\DrarolorAddin.Config"
     Public Shared DrarolorAddinWsUrlKey As String = "DrarolorWsUrl"
 
     Public Shared Sub CreateAppSettingsFile()
@@ -11,9 +11,9 @@ Public Class AppConfigFileSettings
             Dim allText As String = "<?xml version=""1.0"" encoding=""utf-8""?><configuration><appSettings><add key=""" + DrarolorAddinWsUrlKey + """ value=""http://reports.example/Service.asmx""></add><add key=""LastSyncDateTime"" value=""""></add></appSettings></configuration>"
             ' An existing file is never overwritten, so these defaults apply only on first
             ' creation.
-            If Not File.Exists(apconfigPath) Then
+            If Not File.Exists(appConfigPath) Then
                 mydoc.LoadXml(allText)
-                mydoc.Save(apconfigPath)
+                mydoc.Save(appConfigPath)
             End If
 
         Catch e As Exception
@@ -23,7 +23,7 @@ Public Class AppConfigFileSettings
 
     Public Shared Sub UpdateAppSettings(ByVal KeyName As String, ByVal KeyValue As String)
         Dim doc As New XmlDocument
-        doc.Load(apconfigPath)
+        doc.Load(appConfigPath)
 
         For Each element As XmlElement In doc.DocumentElement
             If element.Name = "appSettings" Then
@@ -36,13 +36,13 @@ Public Class AppConfigFileSettings
             End If
         Next
 
-        doc.Save(apconfigPath)
+        doc.Save(appConfigPath)
 
     End Sub
 
     Public Shared Function ReadAppSettings(ByVal KeyName As String) As String
         Dim doc As New XmlDocument
-        doc.Load(apconfigPath)
+        doc.Load(appConfigPath)
 
         For Each element As XmlElement In doc.DocumentElement
             If element.Name = "appSettings" Then
@@ -58,7 +58,7 @@ Public Class AppConfigFileSettings
 
     Public Shared Sub AddToAppSettings(ByVal KeyName As String, ByVal KeyValue As String)
         Dim doc As New XmlDocument
-        doc.Load(apconfigPath)
+        doc.Load(appConfigPath)
 
         For Each element As XmlElement In doc.DocumentElement
             If element.Name = "appSettings" Then
@@ -70,7 +70,7 @@ Public Class AppConfigFileSettings
             End If
         Next
 
-        doc.Save(apconfigPath)
+        doc.Save(appConfigPath)
 
     End Sub
 

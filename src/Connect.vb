@@ -92,9 +92,9 @@ Partial Public Class Connect
         End If
 
     End Sub
-    Private Sub RemoveCustomCommandBar(ByVal commadBarName As String, ByVal reCreateControls As Boolean)
+    Private Sub RemoveCustomCommandBar(ByVal commandBarName As String, ByVal reCreateControls As Boolean)
         Try
-            applicationObject.CommandBars.Item(commadBarName).Delete()
+            applicationObject.CommandBars.Item(commandBarName).Delete()
 
         Catch ex As COMException
 
